@@ -1304,7 +1304,7 @@ Public Class Telescope
                 ' 750 ms before reading. There is no acknowledgement, so whatever the key
                 ' holds at that moment is returned, or the default if it was never written.
                 Thread.Sleep(750)
-                UTCDate = CDate(GetSetting("AstroLink", "AstroGemini", "UTC", "01/01/2000 00:00:00"))
+                UTCDate = Date.ParseExact(GetSetting("AstroLink", "AstroGemini", "UTC", "01/01/2000 00:00:00"), "dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture)
             Else
                 Throw New System.Exception("The scope is not connected")
             End If
