@@ -1318,7 +1318,7 @@ Public Class Telescope
                 ' written day first, with a 24-hour clock (HH).
                 SaveSetting("AstroLink", "AstroGemini", "GetUtc", "FromPC")
                 'AstroGemini is expecting dd/MM/yyyy format.
-                SaveSetting("AstroLink", "AstroGemini", "UTC", Format(Value, "dd/MM/yyyy HH:mm:ss"))
+                SaveSetting("AstroLink", "AstroGemini", "UTC", Value.ToString("dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture))
 
             Else
                 Throw New System.Exception("The scope is not connected")

@@ -195,6 +195,14 @@ Public Class JobTests
         Assert.Equal("15/12/2026 22:05:00", Key("UTC"))
         Assert.Equal(Time, Scope.UTCDate)
         Assert.Equal("FromGemini", Key("GetUtc"))
+        Dim Culture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Scope.UTCDate = Time
+        Finally
+            Globalization.CultureInfo.CurrentCulture = Culture
+        End Try
+        Assert.Equal("15/12/2026 22:05:00", Key("UTC"))
     End Sub
 
     <Fact> Public Sub FlipsTheMeridian()
