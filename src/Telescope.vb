@@ -20,7 +20,7 @@ Public Class Telescope
 
     ' s_csDriverID is the ProgID that INITIALLY appears in the Chooser dialog's drop down list
     ' of telescope devices.  The dialogue assists the user in selecting a ProgID should more than one 
-    ' Helper be installed on the computer.
+    ' driver be installed on the computer.
     '
     Private Shared s_csDriverID As String = "ASCOM.AstroGeminiLink.Telescope"
     ''' <summary>
@@ -52,9 +52,9 @@ Public Class Telescope
 
     End Sub
 
-#Region "Helper Registration Handling"
+#Region "Driver Registration Handling"
     '
-    ' Register or unregister the Helper with the ASCOM Helper Chooser
+    ' Register or unregister the driver with the ASCOM Chooser
     '
     Private Shared Sub RegUnregASCOM(ByVal bRegister As Boolean)
 
@@ -79,7 +79,7 @@ Public Class Telescope
     End Sub
 
     '
-    ' This function registers the Helper with the ASCOM Helper Chooser and 
+    ' This function registers the driver with the ASCOM Chooser and 
     ' is called automatically whenever this class is registered for COM Interop.
     '
     <ComRegisterFunction()> _
@@ -90,7 +90,7 @@ Public Class Telescope
     End Sub
 
     '
-    ' This function unregisters the Helper driver from the ASCOM Helper Chooser and 
+    ' This function unregisters the driver from the ASCOM Chooser and 
     ' is called automatically whenever this class is unregistered from COM Interop.
     '
     <ComUnregisterFunction()> _
@@ -102,7 +102,7 @@ Public Class Telescope
 
 #End Region
 
-#Region "IScope Members"
+#Region "ITelescope Members"
 
     '
     ' Interface definition
