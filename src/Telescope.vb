@@ -457,9 +457,7 @@ Public Class Telescope
     Public ReadOnly Property Description() As String Implements ITelescope.Description
         Get
 
-            Dim d As String = "Interfaccia ASCOM per il controllo del Losmandy Gemini System attraverso AstroGemini 5."
-
-            Description = d
+            Description = "Interfaccia ASCOM per il controllo del Losmandy Gemini System attraverso AstroGemini 5."
 
         End Get
     End Property
@@ -501,11 +499,7 @@ Public Class Telescope
 
     Public ReadOnly Property DriverInfo() As String Implements ITelescope.DriverInfo
         Get
-            Dim m_driverInfo As String
-
-            m_driverInfo = "Interfaccia ASCOM per AstroGemini 5" & vbNewLine & "Versione " & My.Application.Info.Version.ToString
-
-            DriverInfo = m_driverInfo
+            DriverInfo = "Interfaccia ASCOM per AstroGemini 5" & vbNewLine & "Versione " & My.Application.Info.Version.ToString
         End Get
     End Property
 
@@ -520,12 +514,9 @@ Public Class Telescope
     Public ReadOnly Property EquatorialSystem() As EquatorialCoordinateType Implements ITelescope.EquatorialSystem
         Get
 
-            Dim system As String
-
             ' A missing key counts as "2", which is J2000. Values other than "1" and "2" give
             ' equOther.
-            system = GetSetting("AstroLink", "AstroGemini", "EquatorialSystem", "2")
-            Select Case system
+            Select Case GetSetting("AstroLink", "AstroGemini", "EquatorialSystem", "2")
                 Case "1"
                     EquatorialSystem = EquatorialCoordinateType.equLocalTopocentric
                     Exit Property
