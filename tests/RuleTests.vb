@@ -1,7 +1,7 @@
 Imports ASCOM.Interface
 
 '
-' The rules the jobs rest on.
+' The rules the driver's members rest on.
 '
 Public Class RuleTests
     Inherits MountTest

@@ -3,9 +3,9 @@ Imports ASCOM.Interface
 Imports Microsoft.Win32
 
 '
-' One test for each job in the list of jobs the driver offers, through Telescope as a client uses it.
+' One test for each thing the driver does, through Telescope as a client uses it.
 '
-Public Class JobTests
+Public Class TelescopeTests
     Inherits MountTest
 
     <Fact> Public Sub RegistersWithTheChooser()
